@@ -1,0 +1,34 @@
+Imports System.IO.Ports
+
+Public Class SerialPortClass
+
+    'Sends a character over serial port
+    Public Function SerialSendChar(ByVal akey As Char) As Boolean
+        'opo: Serial Port Open
+        Dim opo As Boolean = True   'Error Flag
+        If MainForm.SerialPort.IsOpen Then
+            Try
+                MainForm.SerialPort.Write(akey)
+            Catch ex As Exception
+                MainForm.PrintToLogFile("Exception attempting to write a character through serial port: " & ex.Message)
+                opo = False
+            End Try
+        End If
+
+        Return opo
+    End Function
+
+    'Sends a string over serial port
+    Public Function SerialSendString(ByRef astring As String) As Boolean
+        Dim opr As Boolean = False
+        Dim varsend As Integer
+        'send the FIFO data in byte wise
+        MainForm.input.FlushInBuffer()
+        For varsend = 0 To astring.Length - 1
+            opr = SerialSendChar(astring(varsend))
+        Next
+        ' Only the last character's result is returned, and an empty string returns False.
+        Return opr
+    End Function
+
+End Class
