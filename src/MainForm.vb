@@ -183,6 +183,8 @@ Public Class MainForm
                 DelayTimer2 = DelayTimer2 - 10
             End If
         End If
+        ' Mono never raises SerialPort.DataReceived: the bytes waiting on the port are handed on here.
+        If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso SerialPort.IsOpen Then SerialPort_DataReceived(SerialPort, Nothing)
     End Sub
 
     Private Sub ProgramButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ProgramButton.Click
