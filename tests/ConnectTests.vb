@@ -4,20 +4,31 @@ Public Class ConnectTests
         Return IO.Ports.SerialPort.GetPortNames().Concat({"Auto Connect"}).ToArray()
     End Function
 
+    Private Shared Function Listed() As String()
+        Return OnForm(Function(form) form.COMPortComboBox.Items.Cast(Of String)().ToArray())
+    End Function
+
     <Fact>
     Public Sub StartListsTheSerialPortsThenAutoConnect()
         Assert.Equal("RF430FRL15xH Over-The-Air Programming Utility (using TRF79xx)", OnForm(Function(form) form.Text))
-        Assert.Equal(PortsThenAutoConnect(), OnForm(Function(form) form.COMPortComboBox.Items.Cast(Of String)().ToArray()))
+        Assert.Equal(PortsThenAutoConnect(), Listed())
     End Sub
 
     <Fact>
     Public Sub RefreshListsThePortsAgain()
+        Dim atStart = Listed()
         OnForm(Sub(form)
                    form.COMPortComboBox.Items.Clear()
                    form.COMPortComboBox.Items.Add("/dev/gone")
                    form.Button1.PerformClick()
                End Sub)
-        Assert.Equal(PortsThenAutoConnect(), OnForm(Function(form) form.COMPortComboBox.Items.Cast(Of String)().ToArray()))
+        Dim refreshed = Listed()
+        ' The list that MainForm_Load made goes back, for the start test.
+        OnForm(Sub(form)
+                   form.COMPortComboBox.Items.Clear()
+                   form.COMPortComboBox.Items.AddRange(atStart)
+               End Sub)
+        Assert.Equal(PortsThenAutoConnect(), refreshed)
     End Sub
 
     <Fact>

@@ -40,6 +40,8 @@ Public Class ProgramTests
     <Fact>
     Public Sub ChoosingAFileReadsItsImage()
         Connect("/dev/ttyUSB0")
+        Array.Clear(MainForm.HexData, 0, MainForm.HexData.Length)
+        OnForm(Sub(form) form.ProgramButton.Enabled = False)
         ChooseFile(WriteProgrammingFile(True))
         Assert.Equal(Image(), MainForm.HexData.Take(1944).ToArray())
         Assert.Equal("978", OnForm(Function(form) form.BytesToProgram.Text))
