@@ -37,6 +37,7 @@ Public Class Programmer
                 MainForm.SerialPortStatus.Text = ""
             End If
         Else
+            input = ""
             MessageBox.Show("Please open the serial port before reading or writing blocks.", "Open Serial Port", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
@@ -79,6 +80,7 @@ Public Class Programmer
                 MainForm.SerialPortStatus.Text = ""
             End If
         Else
+            input = ""
             MessageBox.Show("Please open the serial port before reading or writing blocks.", "Open Serial Port", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
@@ -120,6 +122,7 @@ Public Class Programmer
                 MainForm.SerialPortStatus.Text = ""
             End If
         Else
+            input = ""
             MessageBox.Show("Please open the serial port before reading or writing blocks.", "Open Serial Port", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
@@ -194,7 +197,7 @@ Public Class Programmer
                 input = serialPortInput.GetLine(1000)
             Loop While input.CompareTo("Request mode.") = 0
 
-            If input.Length >= NumberBlocks * BlockSize + 4 Then
+            If input.Length >= NumberBlocks * BlockSize * 2 + 4 Then
                 For Runner = 0 To NumberBlocks * BlockSize - 1
                     ' Byte k comes from reply characters 3 + 2k and 4 + 2k. For 3 blocks of 8, the
                     ' 24 bytes span characters 3 to 50, and data must hold all of them.
@@ -498,7 +501,7 @@ Public Class Programmer
                         End If
                     Next
                     'Compare write to read data
-                    If BlockData.Equals(ReadData) Then
+                    If Not BlockData.Take(12).SequenceEqual(ReadData.Take(12)) Then
                         If CurrentBlock <> 0 Then
                             MainForm.PrintToLogFile("Verify Error.")
                             MainForm.SerialPortStatus.ForeColor = Color.Red

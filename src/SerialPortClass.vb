@@ -5,7 +5,7 @@ Public Class SerialPortClass
     'Sends a character over serial port
     Public Function SerialSendChar(ByVal akey As Char) As Boolean
         'opo: Serial Port Open
-        Dim opo As Boolean = True   'Error Flag
+        Dim opo As Boolean = MainForm.SerialPort.IsOpen   'Error Flag
         If MainForm.SerialPort.IsOpen Then
             Try
                 MainForm.SerialPort.Write(akey)
@@ -20,14 +20,14 @@ Public Class SerialPortClass
 
     'Sends a string over serial port
     Public Function SerialSendString(ByRef astring As String) As Boolean
-        Dim opr As Boolean = False
+        Dim opr As Boolean = astring.Length > 0
         Dim varsend As Integer
         'send the FIFO data in byte wise
         MainForm.input.FlushInBuffer()
         For varsend = 0 To astring.Length - 1
-            opr = SerialSendChar(astring(varsend))
+            opr = SerialSendChar(astring(varsend)) And opr
         Next
-        ' Only the last character's result is returned, and an empty string returns False.
+        ' False if any character was not sent, or if the string is empty.
         Return opr
     End Function
 

@@ -45,6 +45,8 @@ Public Class ConnectTests
         Assert.False(OnForm(Function(form) form.SerialPort.IsOpen))
         Assert.Equal(".", OnForm(Function(form) form.SerialPortStatus.Text))
         Assert.Equal(Color.Red, OnForm(Function(form) form.SerialPortStatus.ForeColor))
+        ' Nothing can be sent once the port is closed.
+        Assert.False(OnForm(Function(form) form.serPort.SerialSendString("0108000304FF0000")))
     End Sub
 
     <Fact>
