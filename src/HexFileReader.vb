@@ -9,7 +9,7 @@ Public Class HexFileReader
     Public Function RunScript(ByRef hexfile As String, ByRef SystemControlSet As Boolean, ByRef SystemControlSetting As Byte) As Integer
         Dim Address As Integer = 0
         Dim buf(0 To 4) As Char
-        Dim DataLenRead As Integer
+        Dim NextChar As Integer
         Dim r(0 To 4) As Byte
         Dim Data As Byte
         Dim i As Integer
@@ -24,8 +24,8 @@ Public Class HexFileReader
         Next
         MainForm.BytesProgrammed.ForeColor = Color.Black
         While file.Peek() >= 0
-            DataLenRead = file.Peek()           'Read first element in string
-            Select Case Convert.ToChar(DataLenRead)
+            NextChar = file.Peek()           'Read first element in string
+            Select Case Convert.ToChar(NextChar)
                 Case "@"
                     file.Read(buf, 0, 1)            'Discard @ from buffer
                     file.Read(buf, 0, 4)            'Read address

@@ -147,8 +147,8 @@ Public Class MainForm
 
     Private Function ScriptFileName_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RunScript.Click, ScriptFileName.Click
         Dim openFileDialog1 As OpenFileDialog = New OpenFileDialog()
-        Dim dummyCRC As Boolean
-        Dim dummyPar As Byte
+        Dim systemControlSet As Boolean
+        Dim systemControlSetting As Byte
         openFileDialog1.InitialDirectory = "c:\"
         openFileDialog1.Filter = "txt files (*.txt)|*.txt|All files (*.*)|*.*"
         openFileDialog1.FilterIndex = 2
@@ -167,7 +167,7 @@ Public Class MainForm
             End Try
             ' The file is parsed when it is chosen and again when Program is clicked, so later
             ' edits to the file are picked up.
-            hexReader.RunScript(ScriptFileName.Text, dummyCRC, dummyPar)
+            hexReader.RunScript(ScriptFileName.Text, systemControlSet, systemControlSetting)
         End If
         ' If the dialog is cancelled, the previous name is returned, "No File.txt" at first.
         ScriptFileName_Click = filename
@@ -188,12 +188,12 @@ Public Class MainForm
     End Sub
 
     Private Sub ProgramButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ProgramButton.Click
-        Dim dummyCRC As Boolean
-        Dim dummyPar As Byte
-        hexReader.RunScript(ScriptFileName.Text, dummyCRC, dummyPar)
+        Dim systemControlSet As Boolean
+        Dim systemControlSetting As Byte
+        hexReader.RunScript(ScriptFileName.Text, systemControlSet, systemControlSetting)
         'Clear the log file
         TextBox.Clear()
-        If programmer.ProgramDevice(hexReader.LastAddress, hexReader.FirstAddress, dummyCRC, dummyPar) Then
+        If programmer.ProgramDevice(hexReader.LastAddress, hexReader.FirstAddress, systemControlSet, systemControlSetting) Then
             PrintToLogFile("Programming completed successfully")
         Else
             PrintToLogFile("Programming did NOT completed successfully")

@@ -249,7 +249,7 @@ Public Class Programmer
         Dim BlockData(0 To 28) As Byte                          'Array to hold block data
         Dim i As Integer
         Dim ErrorCode As String
-        Dim PseudoCode As Byte
+        Dim Block0Pending As Byte
         Dim ReadData(0 To 28) As Byte                           'Array to hold read-back data
         Dim j As Integer
         ' These 96 bytes go to RAM as four writes of 3 blocks × 8 bytes.
@@ -383,8 +383,8 @@ Public Class Programmer
             WriteMultipleBlocksRAM(1537 + (i * 3), BlockData, 3, 8)
         Next
 
-        'PseudoCode marks that block 0 still has to be programmed.
-        PseudoCode = 1
+        'Block0Pending marks that block 0 still has to be programmed.
+        Block0Pending = 1
 
         'Program SLA blocks
         While (CurrentAddress <= LastAddress)
@@ -452,7 +452,7 @@ Public Class Programmer
                 MainForm.BytesProgrammed.Text = CurrentAddress.ToString
             Else
                 'write to block 2 thru 127 (in SLA memory) there are 41 & 1/4 blocks in this range
-                If (CurrentAddress >= &H3CC) And (PseudoCode = 1) Then
+                If (CurrentAddress >= &H3CC) And (Block0Pending = 1) Then
                     Dim system_register As Byte
                     'Write the serial number back to the beginning of the memory map. Serial number goes in after the mass erase
                     'Read the system register to get the current register value (serial number can't be written to 0x3CE, 0x3CF in the block)
@@ -466,7 +466,7 @@ Public Class Programmer
                     CurrentAddress = &H3CC                                 'First address of block 2
                     'Now program only block 0.
                     CurrentBlock = 0
-                    PseudoCode = 0
+                    Block0Pending = 0
                 End If
 
                 For i = CurrentAddress To CurrentAddress + 11
