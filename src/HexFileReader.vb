@@ -1,7 +1,6 @@
 Public Class HexFileReader
 
     Private file As System.IO.StreamReader           'The variable for the file being read
-    Private Delay As Long                            'Variable used as a counter, counting the time expired
     Public LastAddress As Integer               'This variable holds the last address used
     Public FirstAddress As Integer = 0          'This variable holds the first address used
 
@@ -10,11 +9,9 @@ Public Class HexFileReader
         Dim Address As Integer = 0
         Dim buf(0 To 4) As Char
         Dim NextChar As Integer
-        Dim r(0 To 4) As Byte
         Dim Data As Byte
         Dim i As Integer
         Dim AddressString As String
-        Dim BytesProgrammed As Integer
         'Lauch file with StreamReader object
         file = My.Computer.FileSystem.OpenTextFileReader(hexfile)
         ' 1943 is &H797, the highest offset stored below, so every byte the file does not set
@@ -74,7 +71,6 @@ Public Class HexFileReader
         ' Address is one past the last byte stored, so bytes stored at 0 to &H3CB give a
         ' LastAddress of &H3CB.
         LastAddress = Address - 1                       'this is the total address used by the Hex file
-        BytesProgrammed = FirstAddress - LastAddress
         MainForm.BytesToProgram.Text = Address          'displays on screen how many bytes need to be programmed and that is the total address as it starts at 0
         file.Close()
         Return FirstAddress

@@ -3,7 +3,6 @@ Imports System.Timers
 
 Public Class MainForm
 
-    Dim file As System.IO.StreamWriter
     Public input As SerialPortDecode
     Public serPort As SerialPortClass
     Public hexReader As HexFileReader

@@ -155,7 +155,7 @@ Public Class Programmer
                 'Format of return string is "@fafb8x" where 8x is the system control setting. Now input is just "8x" now try to place that in var data by trimming input
                 'to a hex value
                 input = input.Substring(3, 2)
-                ReadData = Val("&H" + input.Substring(0, 2))
+                ReadData = Val("&H" + input)
 
             Else
                 MainForm.SerialPortStatus.ForeColor = Color.Red

@@ -20,7 +20,7 @@ Public Class SerialPortDecode
             Case 10, 13 'CR or LF
                 If abyte = 10 Then
                     If line.Length() > 2 Then
-                        lastLine = String.Copy(line)
+                        lastLine = line
                         line = ""
                         pos = 0
                         CharacterReceived = True
